@@ -273,6 +273,20 @@ Public Module GenTypeDef
 #End Region
 
 #Region "Enumerations"
+    ''' <summary>
+    ''' The record types of the drawing stream, read as Int16 by DwgCreate.Dummy_Load.
+    ''' </summary>
+    Public Enum EntTyp As Short
+        DrwEnd = 0
+        DrwLin = 1
+        DrwPly = 2
+        DrwTxt = 3
+        DrwSol = 4
+        DrwHat = 5
+        DrwCir = 6
+        Image = 7
+        MFile = 8
+    End Enum 'EntTyp
     Public Enum PlineType As Integer
         PolyLw = 0
         PolyFt = 1

@@ -1,7 +1,6 @@
 ' Stand-in for the WW.Cad library (WW.Cad.IO): DxfWriter writes a model as an ASCII DXF file;
 ' DwgWriter does not rebuild DWG's binary encoding and writes the same DXF text; PatternReader
 ' reads the hatch patterns of a .pat file.
-Imports System.Globalization
 Imports WW.Cad.Model
 Imports WW.Cad.Model.Entities
 Imports WW.Cad.Model.Tables

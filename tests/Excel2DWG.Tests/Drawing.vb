@@ -1,7 +1,3 @@
-Imports System.Globalization
-Imports System.IO
-Imports Xunit
-
 ''' <summary>
 ''' A drawing stream as a spreadsheet exports it, written into a folder of its own beside a copy
 ''' of the built Excel2DWG.exe alone (no WW library next to it), and the DXF groups of what the

@@ -16,8 +16,19 @@ Public Class ConvertTests
     <Fact>
     Public Sub NoArgumentsEndsAndWritesNothing()
         Dim Drw As New Drawing(False, False, False)
-        Assert.Equal(0, Drawing.Start(Drw.Folder))
-        Assert.Equal({"Excel2DWG.exe"}, Directory.GetFiles(Drw.Folder).Select(Function(Fil) Path.GetFileName(Fil)))
+        Assert.Equal(0, Drw.Run())
+        Assert.Equal({"Excel2DWG.exe", "stream.bin"}, Directory.GetFiles(Drw.Folder).Select(Function(Fil) Path.GetFileName(Fil)).OrderBy(Function(Nam) Nam))
+    End Sub
+
+    <Fact>
+    Public Sub UnwritableFileWaitsAtTheErrorBox()
+        Dim Drw As New Drawing(False, False, False)
+        Drw.Add(1S, 0.0, 0.0, 0.0, 1.0, 1.0, 0.0, 0, "L", "", 0.0F)
+        Using Prc As Process = Drw.Start("/2000", Drw.StreamFile, Path.Combine("nofolder", "out.dxf"))
+            ' The modal message box holds the program until it is clicked.
+            Assert.False(Prc.WaitForExit(10000))
+            Prc.Kill()
+        End Using
     End Sub
 
     <Fact>

@@ -33,25 +33,27 @@ Public Class Drawing
     End Sub
 
     ''' <summary>
-    ''' Ends the stream and runs the program on it, with the temp folder inside Folder; gives the
-    ''' exit code.
+    ''' Runs the program to its end (within a minute) and gives its exit code.
     ''' </summary>
     Public Function Run(ByVal ParamArray Args() As String) As Integer
-        Add(0S)
-        File.WriteAllBytes(StreamFile, Buffer.ToArray)
-        Return Start(Folder, Args)
-    End Function
-
-    Public Shared Function Start(ByVal Folder As String, ByVal ParamArray Args() As String) As Integer
-        Dim Info As New ProcessStartInfo("mono", "Excel2DWG.exe " & String.Join(" ", Args)) With {.WorkingDirectory = Folder, .UseShellExecute = False}
-        Info.EnvironmentVariables("TMPDIR") = Folder
-        Using Prc As Process = Process.Start(Info)
+        Using Prc As Process = Start(Args)
             If Not Prc.WaitForExit(60000) Then
                 Prc.Kill()
                 Assert.Fail("Excel2DWG.exe did not end")
             End If
             Return Prc.ExitCode
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Ends the stream and starts the program in Folder, with the temp folder there too.
+    ''' </summary>
+    Public Function Start(ByVal ParamArray Args() As String) As Process
+        Add(0S)
+        File.WriteAllBytes(StreamFile, Buffer.ToArray)
+        Dim Info As New ProcessStartInfo("mono", "Excel2DWG.exe " & String.Join(" ", Args)) With {.WorkingDirectory = Folder, .UseShellExecute = False}
+        Info.EnvironmentVariables("TMPDIR") = Folder
+        Return Process.Start(Info)
     End Function
 
     ''' <summary>

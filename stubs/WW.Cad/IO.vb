@@ -23,9 +23,7 @@ Namespace IO
                 Dim Code As Integer = Pairs(Inx)
                 Dim Value As Object = Pairs(Inx + 1)
                 Dim Coords As Double() = Nothing
-                If TypeOf Value Is Point3D Then
-                    Coords = {Value.X, Value.Y, Value.Z}
-                ElseIf TypeOf Value Is Vector3D Then
+                If TypeOf Value Is Point3D OrElse TypeOf Value Is Vector3D Then
                     Coords = {Value.X, Value.Y, Value.Z}
                 ElseIf TypeOf Value Is Point2D Then
                     Coords = {Value.X, Value.Y}
@@ -87,6 +85,7 @@ Namespace IO
             Next
             Out.W(0, "ENDSEC", 0, "EOF")
 
+            ' The header comes first but names the next free handle, so it is written last.
             Dim Head As New DxfOut
             Head.W(0, "SECTION", 2, "HEADER", 9, "$ACADVER", 1, Model.Version.ToString, 9, "$HANDSEED", 5, Out.Handle(Head))
             Head.W(9, "$LTSCALE", 40, Model.Header.LineTypeScale, 0, "ENDSEC")

@@ -40,7 +40,8 @@ Namespace Drawing
 
         Public ReadOnly Property Center As Point3D
             Get
-                Return New Point3D(MinPnt.X + Delta.X / 2, MinPnt.Y + Delta.Y / 2, MinPnt.Z + Delta.Z / 2)
+                Dim Dlt As Vector3D = Delta
+                Return New Point3D(MinPnt.X + Dlt.X / 2, MinPnt.Y + Dlt.Y / 2, MinPnt.Z + Dlt.Z / 2)
             End Get
         End Property
     End Class

@@ -27,8 +27,16 @@ Namespace Model.Objects
             End Get
         End Property
 
+        ''' <summary>
+        ''' The picture's width and height in pixels.
+        ''' </summary>
+        Friend ReadOnly Property PixSiz As Point2D
+            Get
+                Return New Point2D(Bitmap.Width, Bitmap.Height)
+            End Get
+        End Property
+
         Friend Sub WriteDxf(ByVal Out As DxfOut)
-            Dim PixSiz As New Point2D(Bitmap.Width, Bitmap.Height)
             Out.W(0, "IMAGEDEF", 5, Out.Handle(Me), 100, "AcDbRasterImageDef", 90, 0, 1, Filename, 10, PixSiz, 11, New Point2D(1, 1), 280, 1, 281, 0)
         End Sub
 
@@ -65,12 +73,13 @@ Namespace Model.Entities
         Public Sub SetDefaultBoundaryVertices()
             BndPts.Clear()
             BndPts.Add(New Point2D(-0.5, -0.5))
-            BndPts.Add(New Point2D(ImageDef.Bitmap.Width - 0.5, ImageDef.Bitmap.Height - 0.5))
+            Dim PixSiz As Point2D = ImageDef.PixSiz
+            BndPts.Add(New Point2D(PixSiz.X - 0.5, PixSiz.Y - 0.5))
         End Sub
 
         Friend Overrides Function BoundPoints() As IEnumerable(Of Point3D)
-            Dim ImgWid As Integer = ImageDef.Bitmap.Width
-            Dim ImgHgt As Integer = ImageDef.Bitmap.Height
+            Dim ImgWid As Double = ImageDef.PixSiz.X
+            Dim ImgHgt As Double = ImageDef.PixSiz.Y
             Return From Inx In {0, 1} From Jnx In {0, 1}
                    Select New Point3D(InsertionPoint.X + Inx * ImgWid * XAxis.X + Jnx * ImgHgt * YAxis.X,
                                       InsertionPoint.Y + Inx * ImgWid * XAxis.Y + Jnx * ImgHgt * YAxis.Y,
@@ -79,7 +88,7 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "IMAGE", "AcDbRasterImage")
-            Out.W(90, 0, 10, InsertionPoint, 11, XAxis, 12, YAxis, 13, New Point2D(ImageDef.Bitmap.Width, ImageDef.Bitmap.Height))
+            Out.W(90, 0, 10, InsertionPoint, 11, XAxis, 12, YAxis, 13, ImageDef.PixSiz)
             Out.W(340, Out.Handle(ImageDef), 70, ImageDisplayFlags, 280, 0, 281, 50, 282, 50, 283, 0, 71, 1, 91, BndPts.Count)
             For Each Vtx As Point2D In BndPts
                 Out.W(14, Vtx)

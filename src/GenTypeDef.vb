@@ -11,7 +11,7 @@ Public Module GenTypeDef
         Dim BegIdx As Long
         Dim InpLen As Long
         Dim OutLen As Long
-        Dim PntCnt As UInteger
+        Dim PntCnt As Long
         Dim TmpArr As List(Of PointXYZ)
         ' PointXYZ is a structure, so each Add stores a copy, and reusing TmpPnt on every pass
         ' leaves earlier points unchanged.
@@ -91,7 +91,7 @@ Public Module GenTypeDef
         Return TmpArr
     End Function 'PNT2ACD
     ''' <summary>
-    ''' Writes "X,Y,Z" with DecPlc fixed decimals, using the current culture's decimal separator.
+    ''' Writes "X,Y,Z" with DecPlc fixed decimals and a decimal point in every culture, as STR2PNT reads it.
     ''' Example: (1.5, 2, -3) with DecPlc 2 gives "1.50,2.00,-3.00".
     ''' </summary>
     Public Function PNT2STR(ByVal UsePnt As PointXYZ, Optional ByVal DecPlc As Integer = 8) As String
@@ -104,19 +104,19 @@ Public Module GenTypeDef
         FmtStr = IIf(DecPlc = 0, "0", "0." & StrDup(DecPlc, "0"))
 
         'Add the x coordinate
-        TmpStr = TmpStr & Format(UsePnt.X, FmtStr)
+        TmpStr = TmpStr & UsePnt.X.ToString(FmtStr, Globalization.CultureInfo.InvariantCulture)
         TmpStr = TmpStr & ","
-        TmpStr = TmpStr & Format(UsePnt.Y, FmtStr)
+        TmpStr = TmpStr & UsePnt.Y.ToString(FmtStr, Globalization.CultureInfo.InvariantCulture)
         TmpStr = TmpStr & ","
-        TmpStr = TmpStr & Format(UsePnt.Z, FmtStr)
+        TmpStr = TmpStr & UsePnt.Z.ToString(FmtStr, Globalization.CultureInfo.InvariantCulture)
 
         Return TmpStr
     End Function 'PNT2STR
     ''' <summary>
     ''' Accepts "x,y" or "x,y,z", separated by commas or spaces and optionally in parentheses. A
     ''' comma wins over a space as the separator, so "1, 2" splits on the comma. Z is read only when
-    ''' there are exactly three parts, and otherwise stays 0. CDbl throws on a part that is not a
-    ''' number.
+    ''' there are exactly three parts, and otherwise stays 0. Numbers take a decimal point in every
+    ''' culture, and a part that is not a number throws a FormatException.
     ''' </summary>
     Public Function STR2PNT(ByVal PntStr As String) As PointXYZ
         Dim CorLst As String()
@@ -132,7 +132,7 @@ Public Module GenTypeDef
         PntStr = PntStr.Replace("(", "")
         ' One Replace pass can leave doubles behind (three spaces become two), so the loop below
         ' repeats until no pair of spaces remains.
-        PntStr = PntStr.Replace(")", "")
+        PntStr = PntStr.Replace(")", "").Trim
 
         'Strip duplicate spaces
         Do Until PntStr.Contains("  ") = False
@@ -158,12 +158,12 @@ Public Module GenTypeDef
             CorLst = PntStr.Split(CChar(CorSep))
 
             'Load the values
-            TmpPnt.X = CDbl(CorLst(0))
+            TmpPnt.X = Double.Parse(CorLst(0), Globalization.CultureInfo.InvariantCulture)
             ' Once a separator was found there are always at least two parts, so index 1 exists.
-            TmpPnt.Y = CDbl(CorLst(1))
+            TmpPnt.Y = Double.Parse(CorLst(1), Globalization.CultureInfo.InvariantCulture)
 
             'Check for a z coordinate
-            If CorLst.Length = 3 Then TmpPnt.Z = CDbl(CorLst(2))
+            If CorLst.Length = 3 Then TmpPnt.Z = Double.Parse(CorLst(2), Globalization.CultureInfo.InvariantCulture)
         End If
 
         Return TmpPnt

@@ -8,7 +8,8 @@ Namespace My
 
         ''' <summary>
         ''' Matching is on the simple name only, so any version of WW, WW.Cad or WW.License is
-        ''' served from the embedded bytes. Other names get Nothing.
+        ''' served from the embedded bytes. A name that is loaded already gets that assembly, so each
+        ''' library is loaded once. Other names get Nothing.
         ''' </summary>
         Private Function ResolveAssemblies(ByVal sender As Object, ByVal e As System.ResolveEventArgs) As System.Reflection.Assembly
             Dim AsmNam As String
@@ -17,6 +18,11 @@ Namespace My
 
             'Get the name of the requested assembly
             AsmNam = AsmObj.Name
+
+            'Hand back a library that is loaded already
+            For Each LodAsm As System.Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies
+                If LodAsm.GetName.Name = AsmNam Then Return LodAsm
+            Next
 
             'Load the embedded libraries
             Select Case AsmNam

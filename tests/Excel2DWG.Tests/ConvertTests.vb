@@ -21,6 +21,16 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub ResolverLoadsEachLibraryOnce()
+        Dim AppTyp As Type = GetType(Excel2DWG.DwgCreate).Assembly.GetType("Excel2DWG.My.MyApplication")
+        Dim Resolve As Reflection.MethodInfo = AppTyp.GetMethod("ResolveAssemblies", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim App As Object = Activator.CreateInstance(AppTyp)
+        Dim First As Object = Resolve.Invoke(App, {Nothing, New ResolveEventArgs("WW.Cad")})
+        Assert.Equal("WW.Cad", CType(First, Reflection.Assembly).GetName.Name)
+        Assert.Same(First, Resolve.Invoke(App, {Nothing, New ResolveEventArgs("WW.Cad, Version=1.0.0.0")}))
+    End Sub
+
+    <Fact>
     Public Sub UnwritableFileWaitsAtTheErrorBox()
         Dim Drw As New Drawing(False, False, False)
         Drw.Add(1S, 0.0, 0.0, 0.0, 1.0, 1.0, 0.0, 0, "L", "", 0.0F)

@@ -11,16 +11,24 @@ Public Class GenTypeDefTests
         Assert.Equal(XYZ2PNT(1, 2), STR2PNT("1, 2"))
         Assert.Equal(XYZ2PNT(1, 2), STR2PNT("1,2,3,4"))
         Assert.Equal(XYZ2PNT(0, 0), STR2PNT("5"))
-        Assert.Throws(Of InvalidCastException)(Function() STR2PNT("a,2"))
+        Assert.Throws(Of FormatException)(Function() STR2PNT("a,2"))
         Assert.Equal(XYZ2PNT(20, 10, 5), NEZ2PNT("10,20,5"))
     End Sub
 
     <Fact>
     Public Sub Pnt2StrAndPnt2AcdGiveTheThreeValues()
-        Dim DecSep As String = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-        Assert.Equal("1.50,2.00,-3.00".Replace(".", DecSep), PNT2STR(XYZ2PNT(1.5, 2, -3), 2))
+        Assert.Equal("1.50,2.00,-3.00", PNT2STR(XYZ2PNT(1.5, 2, -3), 2))
         Assert.Equal("1,3,-3", PNT2STR(XYZ2PNT(1.4, 2.6, -3), 0))
         Assert.Equal({1.5, 2.0, -3.0}, PNT2ACD(XYZ2PNT(1.5, 2, -3)))
+        ' A culture with a decimal comma changes neither the text nor what STR2PNT reads back.
+        Dim OldCul As CultureInfo = CultureInfo.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            Assert.Equal("1.50,2.00,-3.00", PNT2STR(XYZ2PNT(1.5, 2, -3), 2))
+            Assert.Equal(XYZ2PNT(1.5, 2, -3), STR2PNT("1.50,2.00,-3.00"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = OldCul
+        End Try
     End Sub
 
     <Fact>
@@ -30,6 +38,8 @@ Public Class GenTypeDefTests
         Assert.Equal({XYZ2PNT(1, 2, 7), XYZ2PNT(3, 4, 7), XYZ2PNT(5, 6, 7)}, Pts)
         Assert.True(ACD2AXY({1, 2, 3, 4, 5, 6}, Pts, True))
         Assert.Equal({XYZ2PNT(1, 2, 3), XYZ2PNT(4, 5, 6)}, Pts)
+        Assert.True(ACD2AXY({}, Pts, False))
+        Assert.Empty(Pts)
     End Sub
 
     <Fact>

@@ -13,11 +13,9 @@ Namespace My
         ''' </summary>
         Private Function ResolveAssemblies(ByVal sender As Object, ByVal e As System.ResolveEventArgs) As System.Reflection.Assembly
             Dim AsmNam As String
-            ' Declared as Object, so the Name read below is late-bound.
-            Dim AsmObj As Object = New System.Reflection.AssemblyName(e.Name)
 
             'Get the name of the requested assembly
-            AsmNam = AsmObj.Name
+            AsmNam = New System.Reflection.AssemblyName(e.Name).Name
 
             'Hand back a library that is loaded already
             For Each LodAsm As System.Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies

@@ -48,9 +48,7 @@ Public Class DwgCreate
             LnTypLst.Add("DIVIDE", New Double() {0.5, -0.25, 0, -0.25, 0, -0.25})
             LnTypLst.Add("DOT", New Double() {0, -0.25})
             For Each Ln In LnTypLst
-                Dim ltypname As String = Ln.Key
-                Dim ltypdefinition As Double() = Ln.Value
-                DxfMod.LineTypes.Add(New WW.Cad.Model.Tables.DxfLineType(ltypname, ltypname, ltypdefinition))
+                DxfMod.LineTypes.Add(New WW.Cad.Model.Tables.DxfLineType(Ln.Key, Ln.Key, Ln.Value))
             Next
 
             ' set model related settings (factor proportional to drawing extents)

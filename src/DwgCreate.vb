@@ -106,8 +106,7 @@ Public Class DwgCreate
                             DrwPly.VtxPts(I).Y = objReader.ReadDouble
                         Next I
                         DrwPly.Width = objReader.ReadSingle
-                        PntSiz = objReader.ReadInt16
-                        DrwPly.Closed = IIf(PntSiz = 1, True, False)
+                        DrwPly.Closed = (objReader.ReadInt16 = 1)
                         DrwPly.Color = objReader.ReadInt32
                         DrwPly.Layer = New String(objReader.ReadChars(objReader.ReadInt16))
                         DrwPly.Linetype = New String(objReader.ReadChars(objReader.ReadInt16))
@@ -248,8 +247,7 @@ Public Class DwgCreate
                         DrwHat.HpName = New String(objReader.ReadChars(objReader.ReadInt16))
                         DrwHat.HpScale = objReader.ReadSingle
                         DrwHat.HpAngle = objReader.ReadDouble
-                        PntSiz = objReader.ReadInt16
-                        DrwHat.HpDouble = IIf(PntSiz = 1, True, False)
+                        DrwHat.HpDouble = (objReader.ReadInt16 = 1)
                         DrwHat.Color = objReader.ReadInt32
                         DrwHat.Layer = New String(objReader.ReadChars(objReader.ReadInt16))
 

@@ -570,7 +570,7 @@ Public Class DwgCreate
                     Dim IniX As Short = BitConverter.ToInt16(CurDat, 2)
                     Dim CntBt As Short = BitConverter.ToInt16(CurDat, 4)
                     Dim RtnAry As Short = BitConverter.ToInt16(CurDat, 6)
-                    Dim StrBeg As Short = CShort(IIf(RtnAry = 0, 8, 16))
+                    Dim StrBeg As Short = If(RtnAry = 0, 8S, 16S)
                     Dim ASCEnc As New System.Text.ASCIIEncoding()
                     Dim OutStr As String = ASCEnc.GetString(CurDat).Substring(StrBeg, CntBt)
                     WrkLst.Add("Text" & "¦" & IniX.ToString & "," & IniY.ToString)

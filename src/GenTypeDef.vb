@@ -130,11 +130,11 @@ Public Module GenTypeDef
 
         'Strip any opening and closing characters
         PntStr = PntStr.Replace("(", "")
-        ' One Replace pass can leave doubles behind (three spaces become two), so the loop below
-        ' repeats until no pair of spaces remains.
         PntStr = PntStr.Replace(")", "").Trim
 
         'Strip duplicate spaces
+        ' One Replace pass can leave doubles behind (three spaces become two), so the loop below
+        ' repeats until no pair of spaces remains.
         Do Until PntStr.Contains("  ") = False
             'Remove the duplicates
             PntStr = PntStr.Replace("  ", " ")

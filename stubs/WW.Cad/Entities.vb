@@ -26,14 +26,14 @@ Namespace Model.Entities
         ''' when it comes from the layer or none is set, else the RGB as true colour.
         ''' </summary>
         Friend Sub WriteHead(ByVal Out As DxfOut, ByVal DxfTyp As String, ByVal SubCls As String)
-            Out.W(0, DxfTyp, 5, Out.Handle(Me), 100, "AcDbEntity", 8, If(Layer Is Nothing, "0", Layer.Name))
-            If LineType IsNot Nothing Then Out.W(6, LineType.Name)
+            Out.Write(0, DxfTyp, 5, Out.Handle(Me), 100, "AcDbEntity", 8, If(Layer Is Nothing, "0", Layer.Name))
+            If LineType IsNot Nothing Then Out.Write(6, LineType.Name)
             If ColorSource = AttributeSource.Layer OrElse Color.IsEmpty Then
-                Out.W(62, 256)
+                Out.Write(62, 256)
             Else
-                Out.W(420, Color.ToArgb And &HFFFFFF)
+                Out.Write(420, Color.ToArgb And &HFFFFFF)
             End If
-            Out.W(100, SubCls)
+            Out.Write(100, SubCls)
         End Sub
 
         ''' <summary>
@@ -59,7 +59,7 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "LINE", "AcDbLine")
-            Out.W(10, BegPnt, 11, EndPnt)
+            Out.Write(10, BegPnt, 11, EndPnt)
         End Sub
     End Class
 
@@ -76,9 +76,9 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "LWPOLYLINE", "AcDbPolyline")
-            Out.W(90, Vertices.Count, 70, If(Closed, 1, 0), 43, ConstantWidth, 38, Elevation)
+            Out.Write(90, Vertices.Count, 70, If(Closed, 1, 0), 43, ConstantWidth, 38, Elevation)
             For Each Vtx As Point2D In Vertices
-                Out.W(10, Vtx)
+                Out.Write(10, Vtx)
             Next
         End Sub
     End Class
@@ -94,7 +94,7 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "CIRCLE", "AcDbCircle")
-            Out.W(10, Center, 40, Radius)
+            Out.Write(10, Center, 40, Radius)
         End Sub
     End Class
 
@@ -112,7 +112,7 @@ Namespace Model.Entities
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "SOLID", "AcDbTrace")
             For Inx As Integer = 0 To Points.Count - 1
-                Out.W(10 + Inx, Points(Inx))
+                Out.Write(10 + Inx, Points(Inx))
             Next
         End Sub
     End Class

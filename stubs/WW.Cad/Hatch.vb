@@ -36,30 +36,30 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "HATCH", "AcDbHatch")
-            Out.W(10, New Point3D(0, 0, 0), 210, New Vector3D(0, 0, 1))
-            Out.W(2, If(Pattern Is Nothing, "SOLID", Pattern.Name), 70, If(Pattern Is Nothing, 1, 0), 71, 0, 91, BoundaryPaths.Count)
+            Out.Write(10, New Point3D(0, 0, 0), 210, New Vector3D(0, 0, 1))
+            Out.Write(2, If(Pattern Is Nothing, "SOLID", Pattern.Name), 70, If(Pattern Is Nothing, 1, 0), 71, 0, 91, BoundaryPaths.Count)
             For Each Pth As BoundaryPath In BoundaryPaths
-                Out.W(92, Pth.Type, 93, Pth.Edges.Count)
+                Out.Write(92, Pth.Type, 93, Pth.Edges.Count)
                 For Each Edg As BoundaryPath.LineEdge In Pth.Edges
-                    Out.W(72, 1, 10, Edg.BegPnt, 11, Edg.EndPnt)
+                    Out.Write(72, 1, 10, Edg.BegPnt, 11, Edg.EndPnt)
                 Next
-                Out.W(97, 0)
+                Out.Write(97, 0)
             Next
-            Out.W(75, 0, 76, 1)
+            Out.Write(75, 0, 76, 1)
             If Pattern IsNot Nothing Then
-                Out.W(52, 0, 41, Scale, 77, 0, 78, Pattern.Lines.Count)
+                Out.Write(52, 0, 41, Scale, 77, 0, 78, Pattern.Lines.Count)
                 For Each Lin As Double() In Pattern.Lines
                     ' The offset is given along and across the line: DXF wants it turned by the angle.
                     Dim Ang As Double = Lin(0) * System.Math.PI / 180
                     Dim OffX As Double = Lin(3) * System.Math.Cos(Ang) - Lin(4) * System.Math.Sin(Ang)
                     Dim OffY As Double = Lin(3) * System.Math.Sin(Ang) + Lin(4) * System.Math.Cos(Ang)
-                    Out.W(53, Lin(0), 43, Lin(1) * Scale, 44, Lin(2) * Scale, 45, OffX * Scale, 46, OffY * Scale, 79, Lin.Length - 5)
+                    Out.Write(53, Lin(0), 43, Lin(1) * Scale, 44, Lin(2) * Scale, 45, OffX * Scale, 46, OffY * Scale, 79, Lin.Length - 5)
                     For Inx As Integer = 5 To Lin.Length - 1
-                        Out.W(49, Lin(Inx) * Scale)
+                        Out.Write(49, Lin(Inx) * Scale)
                     Next
                 Next
             End If
-            Out.W(98, 0)
+            Out.Write(98, 0)
         End Sub
     End Class
 

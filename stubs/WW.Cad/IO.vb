@@ -18,7 +18,7 @@ Namespace IO
         ''' Writes pairs of group code and value. A point or vector takes three codes (code,
         ''' code + 10, code + 20), a 2D point two; an enumeration is written as its number.
         ''' </summary>
-        Friend Sub W(ByVal ParamArray Pairs() As Object)
+        Friend Sub Write(ByVal ParamArray Pairs() As Object)
             For Inx As Integer = 0 To Pairs.Length - 1 Step 2
                 Dim Code As Integer = Pairs(Inx)
                 Dim Value As Object = Pairs(Inx + 1)
@@ -35,7 +35,7 @@ Namespace IO
                     Text.WriteLine(Convert.ToString(Value, CultureInfo.InvariantCulture))
                 Else
                     For Cnx As Integer = 0 To Coords.Length - 1
-                        W(Code + 10 * Cnx, Coords(Cnx))
+                        Write(Code + 10 * Cnx, Coords(Cnx))
                     Next
                 End If
             Next
@@ -50,11 +50,11 @@ Namespace IO
         End Function
 
         Friend Sub Table(Of T As DxfTableRecord)(ByVal Name As String, ByVal Records As DxfTable(Of T))
-            W(0, "TABLE", 2, Name, 5, Handle(Records), 100, "AcDbSymbolTable", 70, Records.Count)
+            Write(0, "TABLE", 2, Name, 5, Handle(Records), 100, "AcDbSymbolTable", 70, Records.Count)
             For Each Rec As T In Records
                 Rec.WriteDxf(Me)
             Next
-            W(0, "ENDTAB")
+            Write(0, "ENDTAB")
         End Sub
     End Class
 
@@ -65,30 +65,30 @@ Namespace IO
         ''' </summary>
         Public Shared Sub Write(ByVal FileName As String, ByVal Model As DxfModel)
             Dim Out As New DxfOut
-            Out.W(0, "SECTION", 2, "TABLES")
+            Out.Write(0, "SECTION", 2, "TABLES")
             Out.Table("VPORT", Model.VPorts)
             Out.Table("LTYPE", Model.LineTypes)
             Out.Table("LAYER", Model.Layers)
             Out.Table("STYLE", Model.TextStyles)
-            Out.W(0, "ENDSEC", 0, "SECTION", 2, "ENTITIES")
+            Out.Write(0, "ENDSEC", 0, "SECTION", 2, "ENTITIES")
             For Each Ent As DxfEntity In Model.Entities
                 Ent.WriteDxf(Out)
             Next
-            Out.W(0, "ENDSEC", 0, "SECTION", 2, "OBJECTS")
-            Out.W(0, "DICTIONARY", 5, Out.Handle(Model), 100, "AcDbDictionary", 281, 1, 3, "ACAD_IMAGE_DICT", 350, Out.Handle(Model.Images))
-            Out.W(0, "DICTIONARY", 5, Out.Handle(Model.Images), 330, Out.Handle(Model), 100, "AcDbDictionary", 281, 1)
+            Out.Write(0, "ENDSEC", 0, "SECTION", 2, "OBJECTS")
+            Out.Write(0, "DICTIONARY", 5, Out.Handle(Model), 100, "AcDbDictionary", 281, 1, 3, "ACAD_IMAGE_DICT", 350, Out.Handle(Model.Images))
+            Out.Write(0, "DICTIONARY", 5, Out.Handle(Model.Images), 330, Out.Handle(Model), 100, "AcDbDictionary", 281, 1)
             For Each Def In Model.Images
-                Out.W(3, System.IO.Path.GetFileNameWithoutExtension(Def.Filename), 350, Out.Handle(Def))
+                Out.Write(3, System.IO.Path.GetFileNameWithoutExtension(Def.Filename), 350, Out.Handle(Def))
             Next
             For Each Def In Model.Images
                 Def.WriteDxf(Out)
             Next
-            Out.W(0, "ENDSEC", 0, "EOF")
+            Out.Write(0, "ENDSEC", 0, "EOF")
 
             ' The header comes first but names the next free handle, so it is written last.
             Dim Head As New DxfOut
-            Head.W(0, "SECTION", 2, "HEADER", 9, "$ACADVER", 1, Model.Version.ToString, 9, "$HANDSEED", 5, Out.Handle(Head))
-            Head.W(9, "$LTSCALE", 40, Model.Header.LineTypeScale, 0, "ENDSEC")
+            Head.Write(0, "SECTION", 2, "HEADER", 9, "$ACADVER", 1, Model.Version.ToString, 9, "$HANDSEED", 5, Out.Handle(Head))
+            Head.Write(9, "$LTSCALE", 40, Model.Header.LineTypeScale, 0, "ENDSEC")
             System.IO.File.WriteAllText(FileName, Head.Text.ToString & Out.Text.ToString)
         End Sub
     End Class

@@ -37,7 +37,7 @@ Namespace Model.Objects
         End Property
 
         Friend Sub WriteDxf(ByVal Out As DxfOut)
-            Out.W(0, "IMAGEDEF", 5, Out.Handle(Me), 100, "AcDbRasterImageDef", 90, 0, 1, Filename, 10, PixSiz, 11, New Point2D(1, 1), 280, 1, 281, 0)
+            Out.Write(0, "IMAGEDEF", 5, Out.Handle(Me), 100, "AcDbRasterImageDef", 90, 0, 1, Filename, 10, PixSiz, 11, New Point2D(1, 1), 280, 1, 281, 0)
         End Sub
 
         ''' <summary>
@@ -88,10 +88,10 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "IMAGE", "AcDbRasterImage")
-            Out.W(90, 0, 10, InsertionPoint, 11, XAxis, 12, YAxis, 13, ImageDef.PixSiz)
-            Out.W(340, Out.Handle(ImageDef), 70, ImageDisplayFlags, 280, 0, 281, 50, 282, 50, 283, 0, 71, 1, 91, BndPts.Count)
+            Out.Write(90, 0, 10, InsertionPoint, 11, XAxis, 12, YAxis, 13, ImageDef.PixSiz)
+            Out.Write(340, Out.Handle(ImageDef), 70, ImageDisplayFlags, 280, 0, 281, 50, 282, 50, 283, 0, 71, 1, 91, BndPts.Count)
             For Each Vtx As Point2D In BndPts
-                Out.W(14, Vtx)
+                Out.Write(14, Vtx)
             Next
         End Sub
     End Class

@@ -17,7 +17,7 @@ Namespace Model.Tables
         Friend MustOverride Sub WriteDxf(ByVal Out As DxfOut)
 
         Friend Sub WriteHead(ByVal Out As DxfOut, ByVal DxfTyp As String, ByVal SubCls As String)
-            Out.W(0, DxfTyp, 5, Out.Handle(Me), 100, "AcDbSymbolTableRecord", 100, SubCls, 2, Name, 70, 0)
+            Out.Write(0, DxfTyp, 5, Out.Handle(Me), 100, "AcDbSymbolTableRecord", 100, SubCls, 2, Name, 70, 0)
         End Sub
     End Class
 
@@ -37,9 +37,9 @@ Namespace Model.Tables
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "LTYPE", "AcDbLinetypeTableRecord")
-            Out.W(3, Description, 72, 65, 73, Pattern.Length, 40, Pattern.Sum(Function(Len) System.Math.Abs(Len)))
+            Out.Write(3, Description, 72, 65, 73, Pattern.Length, 40, Pattern.Sum(Function(Len) System.Math.Abs(Len)))
             For Each Len As Double In Pattern
-                Out.W(49, Len, 74, 0)
+                Out.Write(49, Len, 74, 0)
             Next
         End Sub
     End Class
@@ -55,9 +55,9 @@ Namespace Model.Tables
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "LAYER", "AcDbLayerTableRecord")
-            Out.W(62, 7)
-            If Not Color.IsEmpty Then Out.W(420, Color.ToArgb And &HFFFFFF)
-            Out.W(6, "CONTINUOUS")
+            Out.Write(62, 7)
+            If Not Color.IsEmpty Then Out.Write(420, Color.ToArgb And &HFFFFFF)
+            Out.Write(6, "CONTINUOUS")
         End Sub
 
         ''' <summary>
@@ -77,7 +77,7 @@ Namespace Model.Tables
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "STYLE", "AcDbTextStyleTableRecord")
-            Out.W(40, 0, 41, 1, 50, 0, 71, 0, 42, 2.5, 3, FontFilename, 4, "")
+            Out.Write(40, 0, 41, 1, 50, 0, 71, 0, 42, 2.5, 3, FontFilename, 4, "")
         End Sub
     End Class
 
@@ -99,7 +99,7 @@ Namespace Model.Tables
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "VPORT", "AcDbViewportTableRecord")
-            Out.W(10, New Point2D(0, 0), 11, New Point2D(1, 1), 12, Center, 40, Height, 41, 1)
+            Out.Write(10, New Point2D(0, 0), 11, New Point2D(1, 1), 12, Center, 40, Height, 41, 1)
         End Sub
     End Class
 End Namespace

@@ -25,7 +25,7 @@ Namespace Model.Entities
 
         Friend Overrides Sub WriteDxf(ByVal Out As DxfOut)
             WriteHead(Out, "MTEXT", "AcDbMText")
-            Out.W(10, InsPnt, 40, Height, 41, Width, 71, AttachmentPoint, 72, 1, 1, Text, 7, "Standard", 11, XAxis)
+            Out.Write(10, InsPnt, 40, Height, 41, Width, 71, AttachmentPoint, 72, 1, 1, Text, 7, "Standard", 11, XAxis)
         End Sub
     End Class
 End Namespace
